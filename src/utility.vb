@@ -1,5 +1,4 @@
 Imports System.Math
-Imports Microsoft.VisualBasic
 Imports System.IO
 
 Imports ZwSoft.ZwCAD.Runtime
