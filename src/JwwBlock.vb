@@ -58,7 +58,7 @@ Public Structure JwwBlock
                 Dim objectid As ObjectId = bt(sName)
 
                 Dim br As BlockReference = New BlockReference(New Point3d(m_dBasePointX, m_dBasePointY, 0), objectid)
-                br.Rotation = m_dRotation * 360 / (2 * Math.PI)
+                br.Rotation = m_dRotation
                 br.ScaleFactors = New Scale3d(dScaleX, dScaleY, 1.0#)
                 ms.AppendEntity(br)
                 t.AddNewlyCreatedDBObject(br, True)

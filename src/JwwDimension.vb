@@ -37,10 +37,17 @@ Public Structure JwwDimension
     ''' <param name="strName">ブロック名称</param>
     ''' <param name="udtHeader">ヘッダー情報</param>
     ''' <param name="iPenColor">描画色</param>
-    ''' <remarks>未完成</remarks>
     Public Sub DefineBlockReference(ByVal strName As String, ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
-        '処理なし
-        Exit Sub
+        Call m_udtText.DefineBlockReference(strName, udtHeader, iPenColor)    '寸法文字
+        Call m_udtLine.DefineBlockReference(strName, udtHeader, iPenColor)            '寸法線分
+        If (m_shtSxfMode) Then            '交線有り
+            Call m_udtExtensionLine1.DefineBlockReference(strName, udtHeader, iPenColor) '寸法補助線1
+            Call m_udtExtensionLine2.DefineBlockReference(strName, udtHeader, iPenColor) '寸法補助線2
+            Call m_udtDot1.DefineBlockReference(strName, udtHeader, iPenColor)           '寸法値起点算出用点1
+            Call m_udtDot2.DefineBlockReference(strName, udtHeader, iPenColor)           '寸法値起点算出用点2
+            Call m_udtRefPoint1.DefineBlockReference(strName, udtHeader, iPenColor)      '指示線起点
+            Call m_udtRefPoint2.DefineBlockReference(strName, udtHeader, iPenColor)      '指示線終点
+        End If
     End Sub
 
     ''' <summary>

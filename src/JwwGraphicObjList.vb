@@ -223,6 +223,8 @@ Public Class JwwGraphicObjList
                         m_udtTextData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
                     End If
 
+                Case 5
+                    m_udtSolidData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
                 Case 6
                     m_udtDimensionData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
                 Case 7

@@ -148,11 +148,9 @@ Module Utility
                 Dim zcBlk As BlockTableRecord = DirectCast(zcTrans.GetObject( _
                         zcBlkTab(BlockTableRecord.ModelSpace), OpenMode.ForWrite), BlockTableRecord)
 
-                ' SetDatabaseDefaults replaces the layer, color, linetype, linetype scale and
-                ' lineweight with the drawing's current values, so any of these set on zcObj
-                ' before this call are lost. zcObj must be an Entity that is not yet in any
+                ' The caller has set the layer, color, linetype and lineweight (after any
+                ' SetDatabaseDefaults of its own). zcObj must be an Entity that is not yet in any
                 ' database.
-                zcObj.SetDatabaseDefaults()
                 CreateZcadObject = zcBlk.AppendEntity(DirectCast(zcObj, Entity))
                 zcTrans.AddNewlyCreatedDBObject(zcObj, True)
                 zcTrans.Commit()

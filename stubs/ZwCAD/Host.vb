@@ -70,7 +70,7 @@ Namespace ZWCAD
             Next
             Dim style = DirectCast(db.Textstyle.Obj, TextStyleTableRecord)
             Console.WriteLine("Text style " & style.Name & " font=" & style.Font.TypeFace & " height=" & Entity.Num(style.TextSize))
-            Console.WriteLine("Dimension style " & DirectCast(db.Dimstyle.Obj, DimStyleTableRecord).Name & " text style " & DirectCast(db.Dimtxsty.Obj, TextStyleTableRecord).Name)
+            Console.WriteLine("Dimension style " & DirectCast(db.Dimstyle.Obj, DimStyleTableRecord).Name & " text style " & If(db.Dimtxsty.IsNull, "(none)", DirectCast(db.Dimtxsty.Obj, TextStyleTableRecord).Name))
             Console.WriteLine("Pdmode " & db.Pdmode)
         End Sub
     End Module
