@@ -54,9 +54,14 @@ Friend Module TestHost
                 Dim message = Window("^JWWImport$")
                 If message <> "" Then
                     Tool("xdotool", "windowfocus --sync " & message)
+                    Dim before = Tool("xclip", "-o -selection clipboard"), copied = before
                     Tool("xdotool", "key ctrl+c")
-                    Thread.Sleep(300)
-                    result.Messages.Add(Tool("xclip", "-o -selection clipboard"))
+                    For wait = 1 To 20
+                        Thread.Sleep(150)
+                        copied = Tool("xclip", "-o -selection clipboard")
+                        If copied <> before Then Exit For
+                    Next
+                    result.Messages.Add(copied)
                     Tool("xdotool", "key Return")
                     Thread.Sleep(300)
                 End If
