@@ -75,14 +75,13 @@ Namespace ZwSoft.ZwCAD.DatabaseServices
 
     Public Class Ellipse
         Inherits Entity
-        Private Normal, MajorAxis As Vector3d
+        Private MajorAxis As Vector3d
         Private ReadOnly RadiusRatio, StartParam, EndParam As Double
         Public Property Center As Point3d
         Friend Overrides ReadOnly Property DxfName As String = "ELLIPSE"
 
         Public Sub New(center As Point3d, unitNormal As Vector3d, majorAxis As Vector3d, radiusRatio As Double, startAngle As Double, endAngle As Double)
             Me.Center = center
-            Normal = unitNormal
             Me.MajorAxis = majorAxis
             Me.RadiusRatio = radiusRatio
             StartParam = startAngle
@@ -91,7 +90,6 @@ Namespace ZwSoft.ZwCAD.DatabaseServices
 
         Public Sub TransformBy(transform As Matrix3d)
             Center = transform.Apply(Center)
-            Normal = transform.Apply(Normal)
             MajorAxis = transform.Apply(MajorAxis)
         End Sub
 
