@@ -31,48 +31,53 @@ Friend Module TestHost
             .RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True, .UseShellExecute = False}
         Dim result As New Run
         Using host = Process.Start(info)
-            Dim output = host.StandardOutput.ReadToEndAsync()
-            Dim errors = host.StandardError.ReadToEndAsync()
-            host.StandardInput.WriteLine("NETLOAD " & Path.Combine(Folder, "JWWImport.dll"))
-            For Each line In lines
-                host.StandardInput.WriteLine(line)
-            Next
-            host.StandardInput.Close()
-            Dim dialogDone = Not lines.Contains("JWWImport")
-            Dim limit = DateTime.Now.AddSeconds(90)
-            Do Until host.WaitForExit(300)
-                Assert.True(DateTime.Now < limit, "the host did not end")
-                If Not dialogDone Then
-                    Dim dialog = Window("^Open$")
-                    If dialog <> "" Then
-                        Tool("xdotool", "windowfocus --sync " & dialog)
-                        Tool("xdotool", If(pick Is Nothing, "key Escape", "type --delay 20 """ & pick & """"))
-                        If pick IsNot Nothing Then Tool("xdotool", "key Return")
-                        dialogDone = True
+            Try
+                Dim output = host.StandardOutput.ReadToEndAsync()
+                Dim errors = host.StandardError.ReadToEndAsync()
+                host.StandardInput.WriteLine("NETLOAD " & Path.Combine(Folder, "JWWImport.dll"))
+                For Each line In lines
+                    host.StandardInput.WriteLine(line)
+                Next
+                host.StandardInput.Close()
+                Dim dialogDone = Not lines.Contains("JWWImport")
+                Dim limit = DateTime.Now.AddSeconds(90)
+                Do Until host.WaitForExit(300)
+                    Assert.True(DateTime.Now < limit, "the host did not end")
+                    If Not dialogDone Then
+                        Dim dialog = Window("^Open$")
+                        If dialog <> "" Then
+                            Thread.Sleep(300)
+                            Tool("xdotool", "windowfocus --sync " & dialog)
+                            Tool("xdotool", If(pick Is Nothing, "key Escape", "type --delay 20 """ & pick & """"))
+                            If pick IsNot Nothing Then Tool("xdotool", "key Return")
+                            dialogDone = True
+                        End If
                     End If
-                End If
-                Dim message = Window("^JWWImport$")
-                If message <> "" Then
-                    Tool("xdotool", "windowfocus --sync " & message)
-                    Dim before = Tool("xclip", "-o -selection clipboard"), copied = before
-                    Tool("xdotool", "key ctrl+c")
-                    For wait = 1 To 20
-                        Thread.Sleep(150)
-                        copied = Tool("xclip", "-o -selection clipboard")
-                        If copied <> before Then Exit For
-                    Next
-                    result.Messages.Add(copied)
-                    Tool("xdotool", "key Return")
-                    Thread.Sleep(300)
-                End If
-            Loop
-            result.Output = output.Result & errors.Result
+                    Dim message = Window("^JWWImport$")
+                    If message <> "" Then
+                        Tool("xdotool", "windowfocus --sync " & message)
+                        Dim before = Tool("xclip", "-o -selection clipboard"), copied = before
+                        Tool("xdotool", "key ctrl+c")
+                        For wait = 1 To 20
+                            Thread.Sleep(150)
+                            copied = Tool("xclip", "-o -selection clipboard")
+                            If copied <> before Then Exit For
+                        Next
+                        result.Messages.Add(copied)
+                        Tool("xdotool", "key Return")
+                        Thread.Sleep(300)
+                    End If
+                Loop
+                result.Output = output.Result & errors.Result
+            Finally
+                If Not host.HasExited Then host.Kill() ' a hung host leaves no window behind for the next test
+            End Try
         End Using
         Return result
     End Function
 
     Private Function Window(name As String) As String
-        Return Tool("xdotool", "search --name """ & name & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+        Return Tool("xdotool", "search --maxdepth 1 --name """ & name & """").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
     End Function
 
     Private Function Tool(command As String, arguments As String) As String
