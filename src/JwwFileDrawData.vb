@@ -37,6 +37,10 @@ Public Class JwwFileDrawData
 
         'グラフィックオブジェクトリスト(CADデータリスト)の読込み
         strErr = Me.m_udtGraphicObjList.ReadDataList(iFileNumber, udtJwwData.m_udtHeader.m_iVerNo)
+        If strErr <> "" Then
+            ReadDrawData = strErr
+            Exit Function
+        End If
 
         'ブロック定義集合の読込み
         strErr = ReadBlockReference(iFileNumber, udtJwwData)

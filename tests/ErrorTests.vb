@@ -42,4 +42,13 @@ Public Class ErrorTests
         AssertNothingDrawn(RunHost(file, "JWWImport"), "データ形式エラー。（ブロック定義データ）")
     End Sub
 
+    <Fact>
+    Public Sub ARecordOfAnUnknownKindIsAFormatError()
+        Dim unknown As New JwwWriter.Record With {.ClassName = "CDataOther", .Write = Sub(f) f.LineData(New JwwWriter.Attr, 0, 0, 2, 2)}
+        Dim file = New JwwWriter(600).Save(Path.Combine(NewFolder(), "unknown.jww"), {JwwWriter.Line(New JwwWriter.Attr, 0, 0, 1, 1), unknown})
+        Dim run = RunHost(file, "JWWImport")
+        AssertNothingDrawn(run, "データ形式エラー。")
+        Assert.DoesNotContain("ブロック", run.Messages(0)) ' the list's own error, not the block part's
+    End Sub
+
 End Class
