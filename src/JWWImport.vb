@@ -335,10 +335,10 @@ Public Class JWWImport
                                     curTextStyleID = style.ObjectId
                                 End If
                             Next
-                            tr.Commit()
                         End If
                     Next
                 End If
+                tr.Commit()
             End Using
         End If
 

@@ -1,6 +1,6 @@
 ' Stand-in for ZWCAD's ZwSoft.ZwCAD.DatabaseServices (not ZWCAD itself): a plain in-memory
 ' drawing. Objects are live references, so every change takes effect at once and a transaction
-' only hands them out.
+' only hands them out, until its commit ends it.
 Imports ZwSoft.ZwCAD.ApplicationServices
 Imports ZwSoft.ZwCAD.Geometry
 Imports ZwSoft.ZwCAD.GraphicsInterface
@@ -202,8 +202,10 @@ Namespace ZwSoft.ZwCAD.DatabaseServices
 
     Public Class Transaction
         Implements IDisposable
+        Private Committed As Boolean ' as in the host, a commit ends the transaction
 
         Public Function GetObject(id As ObjectId, mode As OpenMode, Optional openErased As Boolean = False, Optional forceOnLockedLayers As Boolean = False) As DBObject
+            If Committed Then Throw New Runtime.Exception("eNoActiveTransactions")
             If id.IsNull Then Throw New Runtime.Exception("eNullObjectId")
             Return id.Obj
         End Function
@@ -212,6 +214,8 @@ Namespace ZwSoft.ZwCAD.DatabaseServices
         End Sub
 
         Public Sub Commit()
+            If Committed Then Throw New Runtime.Exception("eNoActiveTransactions")
+            Committed = True
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
