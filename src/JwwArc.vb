@@ -251,9 +251,9 @@ Public Structure JwwArc
         ElseIf (dAngle >= 1.570796326794895) And (dAngle < 3.14159265358979) Then
             EllipseAngle = 3.14159265358979 - Math.Atan(Math.Tan(3.14159265358979 - dAngle) * m_dOblateness)
         ElseIf (dAngle >= 3.14159265358979) And (dAngle < 4.712388980384685) Then
-            ' tan(π + θ) equals tan θ here, so the result falls in [-π, -π/2). That is the
-            ' same direction as the third quadrant, but expressed as a negative value.
-            EllipseAngle = Math.Atan(Math.Tan(3.14159265358979 + dAngle) * m_dOblateness) - 3.14159265358979
+            ' tan(π + θ) equals tan θ here, so the result falls in [π, 3π/2), like the
+            ' other quadrants within [0, 2π).
+            EllipseAngle = Math.Atan(Math.Tan(3.14159265358979 + dAngle) * m_dOblateness) + 3.14159265358979
         ElseIf (dAngle >= 4.712388980384685) And (dAngle < 6.28318530717958) Then
             EllipseAngle = 6.28318530717958 - Math.Atan(Math.Tan(6.28318530717958 - dAngle) * m_dOblateness)
         End If

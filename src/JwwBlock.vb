@@ -27,6 +27,11 @@ Public Structure JwwBlock
     ''' </summary>
     ''' <param name="udtJwwFielDrawData">ブロックデータを含むjwwドロー情報</param>
     Public Sub InsertZBlock(ByRef udtJwwFielDrawData As JwwFileDrawData)
+        '簡易ブロック図形参照番号がブロック数を超えている時落とす
+        If m_iBlockReferenceNumber >= udtJwwFielDrawData.m_iBlockReferenceIndex.Length Then
+            Return
+        End If
+
         'NOTE: ブロック名に*が含まれるとエラーが発生するため、_に置き換える
         Dim sName As String = udtJwwFielDrawData.m_udtBlockReference(udtJwwFielDrawData.m_iBlockReferenceIndex(m_iBlockReferenceNumber)).m_strName
         sName = sName.Replace("*", "_")

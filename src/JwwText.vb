@@ -67,10 +67,10 @@ Public Structure JwwText
             ' Degrees to radians: 90 becomes about 1.5708.
             zcText.Rotation = 3.14159265358979 * m_dAngle / 180
             ' With centred horizontal alignment the alignment point places the text, and here that
-            ' is the file's end point.
+            ' is the middle of the file's start and end points.
             zcText.HorizontalMode = TextHorizontalMode.TextCenter
             zcText.Position = New Point3d(.m_dStartX, .m_dStartY, 0.0#)
-            zcText.AlignmentPoint = New Point3d(.m_dEndX, .m_dEndY, 0.0#)
+            zcText.AlignmentPoint = New Point3d((.m_dStartX + .m_dEndX) / 2, (.m_dStartY + .m_dEndY) / 2, 0.0#)
             'レイヤー・色
             strText = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer).Replace(" "c, "　"c)
             ' Same naming as for solids: hex group, dash, hex layer, then the name with full-width

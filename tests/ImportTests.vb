@@ -15,6 +15,7 @@ Public Class ImportTests
             JwwWriter.Circle(Wall, 20, 0, 5, 0, 2 * Math.PI, 0, 1),
             JwwWriter.Circle(Wall, 40, 0, 5, 0, Math.PI / 2, 0, 1),
             JwwWriter.Circle(Wall, 60, 0, 8, 0, 2 * Math.PI, Math.PI / 2, 0.5),
+            JwwWriter.Circle(Wall, 80, 0, 8, 200 * Math.PI / 180, Math.PI / 2, 0, 0.5),
             JwwWriter.Dot(Wall, 1, 2),
             JwwWriter.Text(Wall, 0, 10, 20, 10, 3, 0, "文字"),
             JwwWriter.Solid(Wall, 0, 20, 5, 20, 0, 25, 5, 25),
@@ -32,8 +33,9 @@ Public Class ImportTests
         Assert.Contains("CIRCLE" & WallLayer & "center (20, 0, 0) radius 5", model)
         Assert.Contains("ARC" & WallLayer & "center (40, 0, 0) radius 5 angles 0 to 1.5708", model)
         Assert.Contains("ELLIPSE" & WallLayer & "center (60, 0, 0) major axis (0, 8, 0) ratio 0.5 params 0 to 6.2832", model)
+        Assert.Contains("ELLIPSE" & WallLayer & "center (80, 0, 0) major axis (8, 0, 0) ratio 0.5 params 3.3216 to 5.3416", model) ' third to fourth quadrant
         Assert.Contains("POINT layer=0-1壁　A color=7 linetype=ByLayer lineweight=25 at (1, 2, 0)", model)
-        Assert.Contains("TEXT layer=0-1壁　A color=7 linetype=ByLayer lineweight=-1 text ""文字"" at (0, 10, 0) align TextCenter (20, 10, 0) height 3", model)
+        Assert.Contains("TEXT layer=0-1壁　A color=7 linetype=ByLayer lineweight=-1 text ""文字"" at (0, 10, 0) align TextCenter (10, 10, 0) height 3", model)
         Assert.Contains("SOLID layer=0-1壁　A color=7 linetype=ByLayer lineweight=-1 corners (0, 20, 0) (5, 20, 0) (5, 25, 0) (0, 25, 0)", model)
         Assert.Contains("LINE" & WallLayer & "from (0, 30, 0) to (10, 30, 0)", model)
         Assert.Contains("TEXT layer=0-1壁　A color=7 linetype=ByLayer lineweight=-1 text ""10""", model)
@@ -57,6 +59,17 @@ Public Class ImportTests
         Dim unpacked = image.Substring(image.IndexOf(" file ") + 6, image.IndexOf(" at (") - image.IndexOf(" file ") - 6)
         Assert.Equal(bitmap, IO.File.ReadAllBytes(unpacked.Replace("\", "/")))
         Assert.DoesNotContain("  TEXT ", drawing)
+    End Sub
+
+    <Fact>
+    Public Sub AnInsertOfAnUndefinedBlockIsSkipped()
+        Dim file = New JwwWriter(600).Save(Path.Combine(NewFolder(), "insert.jww"),
+            {JwwWriter.Block(Wall, 0, 0, 1, 1, 0, 2), JwwWriter.Line(Wall, 0, 0, 10, 0)}, {("B1", {JwwWriter.Line(Wall, 0, 0, 1, 0)})})
+        Dim run = RunHost(file, "JWWImport", "")
+        Assert.DoesNotContain("Error:", run.Output)
+        Assert.Contains("  LINE layer=0-1 color=7 linetype=CONTINUOUS lineweight=25 from (0, 0, 0) to (10, 0, 0)", run.Drawing)
+        Assert.DoesNotContain("  INSERT ", run.Drawing)
+        Assert.Contains("SendCommand: zoom", run.Output)
     End Sub
 
     Private Shared Function OneScaleFile(ParamArray scales As Double()) As String
