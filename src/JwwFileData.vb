@@ -35,44 +35,48 @@ Public Class JwwFileData
         iFileNumber = FreeFile()
         FileOpen(iFileNumber, strFileName, OpenMode.Binary)
 
-        'ヘッダー読込み処理
-        Dim iVerNo As Integer
-        iVerNo = m_udtHeader.ReadHeader1(iFileNumber)
-        Select Case iVerNo  '挙動に変化のないVer.はスルー
-            Case 351
-            Case 420
-            Case 600
-            Case 700
-            Case 0
-                Call MsgBox("JWW形式エラー")
-                ReadJwwData = -1
-                FileClose(iFileNumber)
-                Exit Function
-            Case Else
-                Call MsgBox("このバージョンは、サポートしていません")
-                ReadJwwData = -2
-                FileClose(iFileNumber)
-                Exit Function
-        End Select
-        iRet = m_udtHeader.ReadHeader2(iFileNumber)
+        Try
+            'ヘッダー読込み処理
+            Dim iVerNo As Integer
+            iVerNo = m_udtHeader.ReadHeader1(iFileNumber)
+            Select Case iVerNo  '挙動に変化のないVer.はスルー
+                Case 351
+                Case 420
+                Case 600
+                Case 700
+                Case 0
+                    Call MsgBox("JWW形式エラー")
+                    ReadJwwData = -1
+                    FileClose(iFileNumber)
+                    Exit Function
+                Case Else
+                    Call MsgBox("このバージョンは、サポートしていません")
+                    ReadJwwData = -2
+                    FileClose(iFileNumber)
+                    Exit Function
+            End Select
+            iRet = m_udtHeader.ReadHeader2(iFileNumber)
 
-        Call m_udtHeader.SetLayerName()
+            Call m_udtHeader.SetLayerName()
 
 
-        '描画データの読込み
-        Select Case iRet
-            Case 0
+            '描画データの読込み
+            Select Case iRet
+                Case 0
 
-                strErr = m_udtDrawData.ReadDrawData(iFileNumber, Me)
-            Case Else
-                Call MsgBox("ヘッドデータ読込みエラー。")
-        End Select
+                    strErr = m_udtDrawData.ReadDrawData(iFileNumber, Me)
+                Case Else
+                    Call MsgBox("ヘッドデータ読込みエラー。")
+                    ReadJwwData = -3
+            End Select
 
-        If (strErr <> "") Then
-            Call MsgBox(strErr & vbCrLf)
-            ReadJwwData = -3
-        End If
+            If (strErr <> "") Then
+                Call MsgBox(strErr & vbCrLf)
+                ReadJwwData = -3
+            End If
 
-        FileClose(iFileNumber)
+        Finally
+            FileClose(iFileNumber)
+        End Try
     End Function
 End Class
