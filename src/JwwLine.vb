@@ -77,7 +77,7 @@ Public Structure JwwLine
 
         Dim bID As ObjectId
         Dim zcLine As Line = New Line()
-        InsertLine(zcLine, udtHeader)
+        InsertLine(zcLine, udtHeader, iPenColor)
 
         bID = Utility.CreateZcadObjectInBlock(strName, doc, zcLine)
 
@@ -91,7 +91,7 @@ Public Structure JwwLine
 
         Dim bID As ObjectId
         Dim zcLine As Line = New Line()
-        InsertLine(zcLine, udtHeader)
+        InsertLine(zcLine, udtHeader, iPenColor)
 
         bID = Utility.CreateZcadObject(doc, zcLine)
 
