@@ -73,15 +73,13 @@ Module Utility
             FileGet(iFileNumber, bytTmp)
             ' 先頭8bitが255の時、16bitの符号無し整数を持つ
             shtLengthOfData = bytTmp
-            ' Short is signed, so a 16-bit count of 32768 or more reads as negative, and Space
-            ' then raises an error.
             If shtLengthOfData = 255 Then
                 FileGet(iFileNumber, shtLengthOfData)
             End If
         End If
 
-        ' 空文字での初期化
-        strReturn = Space(shtLengthOfData)
+        ' 空文字での初期化（Shortは符号付きなので、32768以上の長さは&HFFFFで戻す）
+        strReturn = Space(shtLengthOfData And &HFFFF)
 
         ' 文字列を読み込む。
         FileGet(iFileNumber, strReturn, , False)
@@ -252,11 +250,12 @@ Module Utility
                     ' With the origin at 0,0,0, entity coordinates act as offsets from each
                     ' reference's insertion point.
                     zcBlkTabRcd.Origin = New Point3d(0.0, 0.0, 0.0)
-                    CreateZcadObjectInBlock = zcBlkTabRcd.AppendEntity(DirectCast(zcObj, Entity))
                     zcBlkTab.UpgradeOpen()
                     zcBlkTab.Add(zcBlkTabRcd)
 
                     zcTrans.AddNewlyCreatedDBObject(DirectCast(zcBlkTabRcd, DBObject), True)
+                    CreateZcadObjectInBlock = zcBlkTabRcd.AppendEntity(DirectCast(zcObj, Entity))
+                    zcTrans.AddNewlyCreatedDBObject(DirectCast(zcObj, DBObject), True)
 
                 End Using
             End If
