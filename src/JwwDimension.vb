@@ -38,7 +38,9 @@ Public Structure JwwDimension
     ''' <param name="udtHeader">ヘッダー情報</param>
     ''' <param name="iPenColor">描画色</param>
     Public Sub DefineBlockReference(ByVal strName As String, ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
-        Call m_udtText.DefineBlockReference(strName, udtHeader, iPenColor)    '寸法文字
+        If (m_udtObjAttribute.m_shtFlg And 32) = 0 Then   '非表示でない時
+            Call m_udtText.DefineBlockReference(strName, udtHeader, iPenColor)    '寸法文字
+        End If
         Call m_udtLine.DefineBlockReference(strName, udtHeader, iPenColor)            '寸法線分
         If (m_shtSxfMode) Then            '交線有り
             Call m_udtExtensionLine1.DefineBlockReference(strName, udtHeader, iPenColor) '寸法補助線1
@@ -59,7 +61,7 @@ Public Structure JwwDimension
     Public Sub DrawMeasure(ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
 
         If (m_udtObjAttribute.m_shtFlg And 32) Then   '非表示
-            Call m_udtText.DrawHText(udtHeader, iPenColor)    '寸法文字
+            '寸法文字は描画しない
         Else
             Call m_udtText.DrawHText(udtHeader, iPenColor)    '寸法文字
         End If

@@ -182,7 +182,7 @@ Public Class JwwFileDrawData
                     '拡張子.gzは取り除く
                     strName = Left(strName, Len(strName) - 3)
                 End If
-                If (0 <> InStr(strText, strName)) Then
+                If (0 <> InStr(strText, strName)) And (0 <> InStr(strText, ",")) Then
                     strText = "^@BM" & strTempFolderName & "\" & Format(i, "") & ".bmp" & Mid(strText, InStr(strText, ","))
                     '見つけたら終了
                     Exit For

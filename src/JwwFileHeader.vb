@@ -331,7 +331,7 @@ Public Class JwwFileHeader
         m_strUDColorName(15) = "lightgray"
         m_strUDColorName(16) = "darkgray"
 
-        For i = 0 To 256
+        For i = 17 To 256
             m_strUDColorName(i) = ""
         Next
 

@@ -30,15 +30,19 @@ Public Structure JwwImageData
             Dim zip As New System.IO.Compression.GZipStream(fs, System.IO.Compression.CompressionMode.Decompress)
             Dim fout As New System.IO.FileStream(strImageFileName, IO.FileMode.Create, IO.FileAccess.Write)
             Dim buffer(1024) As Byte
-            While True
-                i = zip.Read(buffer, 0, buffer.Length)
-                If i = 0 Then
-                    Exit While
-                End If
-                fout.Write(buffer, 0, i)
-            End While
-            fout.Close()
-            zip.Close()
+            Try
+                While True
+                    i = zip.Read(buffer, 0, buffer.Length)
+                    If i = 0 Then
+                        Exit While
+                    End If
+                    fout.Write(buffer, 0, i)
+                End While
+            Finally
+                fout.Close()
+                zip.Close()
+                Kill(strGzFileName)
+            End Try
             ReDim m_bytData(CInt(FileLen(strImageFileName) - 1))
             FileOpen(iTempFileNumber, strImageFileName, OpenMode.Binary)
             FileGet(iTempFileNumber, m_bytData)
