@@ -47,12 +47,10 @@ Public Class JwwFileData
                 Case 0
                     Call MsgBox("JWW形式エラー")
                     ReadJwwData = -1
-                    FileClose(iFileNumber)
                     Exit Function
                 Case Else
                     Call MsgBox("このバージョンは、サポートしていません")
                     ReadJwwData = -2
-                    FileClose(iFileNumber)
                     Exit Function
             End Select
             iRet = m_udtHeader.ReadHeader2(iFileNumber)
