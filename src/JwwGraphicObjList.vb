@@ -155,31 +155,31 @@ Public Class JwwGraphicObjList
             End Select
             m_udtDrawOrder(i).m_iDataType = mudtNumberList.GetDataType(udtNumber)
             Select Case m_udtDrawOrder(i).m_iDataType
-                Case 1
+                Case DATA_LINE
                     iLineDataNumber += 1
                     m_udtLineData(iLineDataNumber).ReadLineData(iFileNumber)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iLineDataNumber
-                Case 2
+                Case DATA_CIRCLE
                     iCircleDataNumber += 1
                     m_udtCircleData(iCircleDataNumber).ReadCircleData(iFileNumber)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iCircleDataNumber
-                Case 3
+                Case DATA_DOT
                     iDotDataNumber += 1
                     m_udtDotData(iDotDataNumber).ReadDotData(iFileNumber)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iDotDataNumber
-                Case 4
+                Case DATA_TEXT
                     iTextDataNumber += 1
                     m_udtTextData(iTextDataNumber).ReadTextData(iFileNumber)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iTextDataNumber
-                Case 5
+                Case DATA_SOLID
                     iSolidDataNumber += 1
                     m_udtSolidData(iSolidDataNumber).ReadSolidData(iFileNumber)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iSolidDataNumber
-                Case 6
+                Case DATA_DIMENSION
                     iDimensionDataNumber += 1
                     m_udtDimensionData(iDimensionDataNumber).ReadMeasureData(iFileNumber, iVerNosion)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iDimensionDataNumber
-                Case 7
+                Case DATA_BLOCK
                     iBlockDataNumber += 1
                     m_udtBlockData(iBlockDataNumber).ReadBlockData(iFileNumber)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iBlockDataNumber
@@ -204,17 +204,17 @@ Public Class JwwGraphicObjList
         For i = 1 To UBound(m_udtDrawOrder)
             iIndex = m_udtDrawOrder(i).m_lDataTypeOrder
             Select Case m_udtDrawOrder(i).m_iDataType
-                Case 1
+                Case DATA_LINE
                     m_udtLineData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
-                Case 2
+                Case DATA_CIRCLE
                     If m_udtCircleData(iIndex).m_dOblateness = 1# And Math.Abs(m_udtCircleData(iIndex).m_dArcAngle) > 0.1 And Math.Abs(m_udtCircleData(iIndex).m_dRadius) > 0.5 Then
                         m_udtCircleData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
                     Else
                         m_udtCircleData(iIndex).DefineEllipseBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
                     End If
-                Case 3
+                Case DATA_DOT
                     m_udtDotData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
-                Case 4
+                Case DATA_TEXT
                     If Left$(m_udtTextData(iIndex).m_strString, 4) = "^@BM" Then
 
                     ElseIf (m_udtTextData(iIndex).m_udtObjAttribute.m_shtFlg And 32) <> 0 Then
@@ -223,11 +223,11 @@ Public Class JwwGraphicObjList
                         m_udtTextData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
                     End If
 
-                Case 5
+                Case DATA_SOLID
                     m_udtSolidData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
-                Case 6
+                Case DATA_DIMENSION
                     m_udtDimensionData(iIndex).DefineBlockReference(strName, udtJwwData.m_udtHeader, iPenColor)
-                Case 7
+                Case DATA_BLOCK
                     m_udtBlockData(iIndex).DefineBlockReference(strName, udtJwwData, iPenColor)
             End Select
         Next
@@ -259,17 +259,17 @@ Public Class JwwGraphicObjList
         For i = 1 To UBound(m_udtDrawOrder)
             iIndex = m_udtDrawOrder(i).m_lDataTypeOrder
             Select Case m_udtDrawOrder(i).m_iDataType
-                Case 1
+                Case DATA_LINE
                     m_udtLineData(iIndex).Draw(udtJwwData.m_udtHeader, iPenColor)
-                Case 2
+                Case DATA_CIRCLE
                     If m_udtCircleData(iIndex).m_dOblateness = 1# And Math.Abs(m_udtCircleData(iIndex).m_dArcAngle) > 0.1 And Math.Abs(m_udtCircleData(iIndex).m_dRadius) > 0.5 Then
                         m_udtCircleData(iIndex).Draw(udtJwwData.m_udtHeader, iPenColor)
                     Else
                         m_udtCircleData(iIndex).DrawEllipse(udtJwwData.m_udtHeader, iPenColor)
                     End If
-                Case 3
+                Case DATA_DOT
                     m_udtDotData(iIndex).Draw(udtJwwData.m_udtHeader, iPenColor)
-                Case 4
+                Case DATA_TEXT
                     If Left$(m_udtTextData(iIndex).m_strString, 4) = "^@BM" Then
 
                     ElseIf (m_udtTextData(iIndex).m_udtObjAttribute.m_shtFlg And 32) <> 0 Then
@@ -277,9 +277,9 @@ Public Class JwwGraphicObjList
                     Else
                         m_udtTextData(iIndex).DrawHText(udtJwwData.m_udtHeader, iPenColor)
                     End If
-                Case 6
+                Case DATA_DIMENSION
                     m_udtDimensionData(iIndex).DrawMeasure(udtJwwData.m_udtHeader, iPenColor)
-                Case 7
+                Case DATA_BLOCK
                     m_udtBlockData(iIndex).InsertZBlock(udtJwwData.m_udtDrawData)
             End Select
         Next

@@ -76,38 +76,38 @@ Public Class JwwNumberList
 
             Select Case udtNumber.m_iData
                 Case m_udtLine.m_iData
-                    GetDataType = 1
+                    GetDataType = DATA_LINE
                 Case m_udtCircle.m_iData
-                    GetDataType = 2
+                    GetDataType = DATA_CIRCLE
                 Case m_udtDot.m_iData
-                    GetDataType = 3
+                    GetDataType = DATA_DOT
                 Case m_udtText.m_iData
-                    GetDataType = 4
+                    GetDataType = DATA_TEXT
                 Case m_udtSolid.m_iData
-                    GetDataType = 5
+                    GetDataType = DATA_SOLID
                 Case m_udtDimension.m_iData
-                    GetDataType = 6
+                    GetDataType = DATA_DIMENSION
                 Case m_udtBlock.m_iData
-                    GetDataType = 7
+                    GetDataType = DATA_BLOCK
                 Case Else
                     GetDataType = 0
             End Select
         Else
             Select Case udtNumber.m_shtData
                 Case m_udtLine.m_shtData
-                    GetDataType = 1
+                    GetDataType = DATA_LINE
                 Case m_udtCircle.m_shtData
-                    GetDataType = 2
+                    GetDataType = DATA_CIRCLE
                 Case m_udtDot.m_shtData
-                    GetDataType = 3
+                    GetDataType = DATA_DOT
                 Case m_udtText.m_shtData
-                    GetDataType = 4
+                    GetDataType = DATA_TEXT
                 Case m_udtSolid.m_shtData
-                    GetDataType = 5
+                    GetDataType = DATA_SOLID
                 Case m_udtDimension.m_shtData
-                    GetDataType = 6
+                    GetDataType = DATA_DIMENSION
                 Case m_udtBlock.m_shtData
-                    GetDataType = 7
+                    GetDataType = DATA_BLOCK
                 Case Else
                     GetDataType = 0
             End Select
