@@ -38,7 +38,7 @@ Public Structure JwwArc
         zcDoc = ZcApp.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         ' This is a full circle when the sweep is within 1e-6 of 2π; any other sweep,
         ' including a negative one, becomes an arc.
-        If (m_dArcAngle - 6.28318530717958 < 0.000001) And (m_dArcAngle - 6.28318530717958 > -0.000001) Then
+        If (m_dArcAngle - PAI2 < 0.000001) And (m_dArcAngle - PAI2 > -0.000001) Then
             Dim zcCircle As New ZcApp.DatabaseServices.Circle
             zcCircle.Center = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
             InsertCircle(zcCircle, udtHeader)
@@ -67,11 +67,11 @@ Public Structure JwwArc
 
         ' The full ellipse uses parameters 0 to 2π. The slope is applied afterwards by
         ' rotation, not through the major axis vector.
-        If (m_dArcAngle - 6.28318530717958 < 0.000001) And (m_dArcAngle - 6.28318530717958 > -0.000001) Then
+        If (m_dArcAngle - PAI2 < 0.000001) And (m_dArcAngle - PAI2 > -0.000001) Then
             ptCenter = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
             ' The major axis lies along X with length m_dRadius, and the minor/major ratio is
             ' m_dOblateness.
-            zcEllipse = New ZcApp.DatabaseServices.Ellipse(ptCenter, normal, New ZcApp.Geometry.Vector3d(m_dRadius, 0, 0), m_dOblateness, 0, 6.28318530717958)
+            zcEllipse = New ZcApp.DatabaseServices.Ellipse(ptCenter, normal, New ZcApp.Geometry.Vector3d(m_dRadius, 0, 0), m_dOblateness, 0, PAI2)
         Else
             If 0 < m_dArcAngle Then
                 EndAngle = m_dStartAngle + m_dArcAngle
@@ -84,10 +84,10 @@ Public Structure JwwArc
             End If
 
             'increase 2PI or decrease 2PI for making startAngle < endAngle
-            m_dStartAngle = m_dStartAngle - Int(m_dStartAngle / 6.28318530717958) * 6.28318530717958
+            m_dStartAngle = m_dStartAngle - Int(m_dStartAngle / PAI2) * PAI2
             ' Int floors, so negative angles also land in [0, 2π). For example, -1 becomes -1
             ' + 2π ≈ 5.283.
-            EndAngle = EndAngle - Int(EndAngle / 6.28318530717958) * 6.28318530717958
+            EndAngle = EndAngle - Int(EndAngle / PAI2) * PAI2
 
             ' Turns on-screen angles into ellipse parameters. This must happen after
             ' normalising, because EllipseAngle only handles the range [0, 2π).
@@ -97,7 +97,7 @@ Public Structure JwwArc
             ' If the converted end is not past the start, the start is moved back 2π so the
             ' sweep stays positive.
             If EndAngle <= m_dStartAngle Then
-                m_dStartAngle = m_dStartAngle - 6.28318530717958
+                m_dStartAngle = m_dStartAngle - PAI2
             End If
 
             ptCenter = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
@@ -131,7 +131,7 @@ Public Structure JwwArc
     Public Sub Draw(ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
         Dim idObj As ZcApp.DatabaseServices.ObjectId
         Dim zcDoc As ZcApp.ApplicationServices.Document = ZcApp.ApplicationServices.Application.DocumentManager.MdiActiveDocument
-        If (m_dArcAngle - 6.28318530717958 < 0.000001) And (m_dArcAngle - 6.28318530717958 > -0.000001) Then
+        If (m_dArcAngle - PAI2 < 0.000001) And (m_dArcAngle - PAI2 > -0.000001) Then
             Dim zcCircle As New ZcApp.DatabaseServices.Circle
             zcCircle.Center = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
             InsertCircle(zcCircle, udtHeader)
@@ -198,9 +198,9 @@ Public Structure JwwArc
         Dim ucsNormal As ZcApp.Geometry.Vector3d = ucsXDir.CrossProduct(ucsYDir)
         Dim normal As ZcApp.Geometry.Vector3d = ucsNormal.GetNormal
 
-        If (m_dArcAngle - 6.28318530717958 < 0.000001) And (m_dArcAngle - 6.28318530717958 > -0.000001) Then
+        If (m_dArcAngle - PAI2 < 0.000001) And (m_dArcAngle - PAI2 > -0.000001) Then
             ptCenter = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
-            zcEllipse = New ZcApp.DatabaseServices.Ellipse(ptCenter, normal, New ZcApp.Geometry.Vector3d(m_dRadius, 0, 0), m_dOblateness, 0, 6.28318530717958)
+            zcEllipse = New ZcApp.DatabaseServices.Ellipse(ptCenter, normal, New ZcApp.Geometry.Vector3d(m_dRadius, 0, 0), m_dOblateness, 0, PAI2)
         Else
             If 0 < m_dArcAngle Then
                 EndAngle = m_dStartAngle + m_dArcAngle
@@ -210,14 +210,14 @@ Public Structure JwwArc
             End If
 
             'increase 2PI or decrease 2PI for making startAngle < endAngle
-            m_dStartAngle = m_dStartAngle - Int(m_dStartAngle / 6.28318530717958) * 6.28318530717958
-            EndAngle = EndAngle - Int(EndAngle / 6.28318530717958) * 6.28318530717958
+            m_dStartAngle = m_dStartAngle - Int(m_dStartAngle / PAI2) * PAI2
+            EndAngle = EndAngle - Int(EndAngle / PAI2) * PAI2
 
             m_dStartAngle = EllipseAngle(m_dStartAngle)
             EndAngle = EllipseAngle(EndAngle)
 
             If EndAngle <= m_dStartAngle Then
-                m_dStartAngle = m_dStartAngle - 6.28318530717958
+                m_dStartAngle = m_dStartAngle - PAI2
             End If
 
             ptCenter = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
@@ -248,14 +248,14 @@ Public Structure JwwArc
     Private Function EllipseAngle(ByVal dAngle As Double) As Double
         If (dAngle > 0) And (dAngle < 1.570796326794895) Then
             EllipseAngle = Math.Atan(Math.Tan(dAngle) * m_dOblateness)
-        ElseIf (dAngle >= 1.570796326794895) And (dAngle < 3.14159265358979) Then
-            EllipseAngle = 3.14159265358979 - Math.Atan(Math.Tan(3.14159265358979 - dAngle) * m_dOblateness)
-        ElseIf (dAngle >= 3.14159265358979) And (dAngle < 4.712388980384685) Then
+        ElseIf (dAngle >= 1.570796326794895) And (dAngle < PAI) Then
+            EllipseAngle = PAI - Math.Atan(Math.Tan(PAI - dAngle) * m_dOblateness)
+        ElseIf (dAngle >= PAI) And (dAngle < 4.712388980384685) Then
             ' tan(π + θ) equals tan θ here, so the result falls in [π, 3π/2), like the
             ' other quadrants within [0, 2π).
-            EllipseAngle = Math.Atan(Math.Tan(3.14159265358979 + dAngle) * m_dOblateness) + 3.14159265358979
-        ElseIf (dAngle >= 4.712388980384685) And (dAngle < 6.28318530717958) Then
-            EllipseAngle = 6.28318530717958 - Math.Atan(Math.Tan(6.28318530717958 - dAngle) * m_dOblateness)
+            EllipseAngle = Math.Atan(Math.Tan(PAI + dAngle) * m_dOblateness) + PAI
+        ElseIf (dAngle >= 4.712388980384685) And (dAngle < PAI2) Then
+            EllipseAngle = PAI2 - Math.Atan(Math.Tan(PAI2 - dAngle) * m_dOblateness)
         End If
     End Function
 End Structure

@@ -65,7 +65,7 @@ Public Structure JwwText
             End If
             zcText.TextString = .m_strString
             ' Degrees to radians: 90 becomes about 1.5708.
-            zcText.Rotation = 3.14159265358979 * m_dAngle / 180
+            zcText.Rotation = PAI * m_dAngle / 180
             ' With centred horizontal alignment the alignment point places the text, and here that
             ' is the middle of the file's start and end points.
             zcText.HorizontalMode = TextHorizontalMode.TextCenter
