@@ -244,7 +244,7 @@ Public Class JWWImport
         ' The text style is set first because the ObjectId it returns becomes the dimension
         ' style's text style.
         blockId = Me.ChangeFontAndSize(dScale)
-        Me.ChangeDimStlye(dScale, blockId)
+        Me.ChangeDimStyle(dScale, blockId)
 
         ' Zooming to extents comes last, so the view covers the drawing after any rescale.
         strComNum = "zoom" & vbLf & "e" & vbLf
@@ -258,7 +258,7 @@ Public Class JWWImport
     ''' it becomes the current style, and its settings are copied into the database's current
     ''' dimension variables.
     ''' </summary>
-    Public Sub ChangeDimStlye(ByVal dScale As Double, ByVal curTextStyleID As ObjectId)
+    Public Sub ChangeDimStyle(ByVal dScale As Double, ByVal curTextStyleID As ObjectId)
 
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
@@ -360,10 +360,10 @@ Public Class JWWImport
     ''' succeeds.
     ''' </summary>
     Public Sub NewDrawing()
-        Dim strTempletName As String = "zwcadiso.dwt"
+        Dim strTemplateName As String = "zwcadiso.dwt"
         Dim doc As Document
         Dim docs As ZwSoft.ZwCAD.ApplicationServices.DocumentCollection = Application.DocumentManager
-        doc = docs.Add(strTempletName)
+        doc = docs.Add(strTemplateName)
         If doc IsNot Nothing Then
             docs.MdiActiveDocument = doc
         End If

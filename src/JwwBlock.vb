@@ -25,15 +25,15 @@ Public Structure JwwBlock
     ''' <summary>
     ''' ブロック参照を現在の空間に挿入する
     ''' </summary>
-    ''' <param name="udtJwwFielDrawData">ブロックデータを含むjwwドロー情報</param>
-    Public Sub InsertZBlock(ByRef udtJwwFielDrawData As JwwFileDrawData)
+    ''' <param name="udtJwwFileDrawData">ブロックデータを含むjwwドロー情報</param>
+    Public Sub InsertZBlock(ByRef udtJwwFileDrawData As JwwFileDrawData)
         '簡易ブロック図形参照番号がブロック数を超えている時落とす
-        If m_iBlockReferenceNumber >= udtJwwFielDrawData.m_iBlockReferenceIndex.Length Then
+        If m_iBlockReferenceNumber >= udtJwwFileDrawData.m_iBlockReferenceIndex.Length Then
             Return
         End If
 
         'NOTE: ブロック名に*が含まれるとエラーが発生するため、_に置き換える
-        Dim sName As String = udtJwwFielDrawData.m_udtBlockReference(udtJwwFielDrawData.m_iBlockReferenceIndex(m_iBlockReferenceNumber)).m_strName
+        Dim sName As String = udtJwwFileDrawData.m_udtBlockReference(udtJwwFileDrawData.m_iBlockReferenceIndex(m_iBlockReferenceNumber)).m_strName
         sName = sName.Replace("*", "_")
 
         ' 単位をチェック

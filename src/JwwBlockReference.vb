@@ -13,13 +13,13 @@ Public Structure JwwBlockReference
     End Sub
 
     'ブロック参照データの読込み
-    Public Sub ReadBlockReference(ByRef iFileNumber As Integer, ByVal iVerNosion As Integer)
+    Public Sub ReadBlockReference(ByRef iFileNumber As Integer, ByVal iVerNo As Integer)
         m_udtObjAttribute.ReadObjAttributeData(iFileNumber)
         FileGet(iFileNumber, m_iNumber)
         FileGet(iFileNumber, m_iReffered)
         FileGet(iFileNumber, m_iTime)
         m_strName = GetText(iFileNumber, 0)
-        Call m_udtGraphicObjList.ReadDataList(iFileNumber, iVerNosion)
+        Call m_udtGraphicObjList.ReadDataList(iFileNumber, iVerNo)
     End Sub
 
     Public Sub CreateNullBlockReference()

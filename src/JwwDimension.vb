@@ -12,7 +12,7 @@ Public Structure JwwDimension
     Public m_udtRefPoint2 As JwwDot                           'CDot        指示線終点（交線時）
 
     'データの読込み
-    Public Sub ReadMeasureData(ByRef iFileNumber As Integer, ByRef iVerNosion As Integer)
+    Public Sub ReadMeasureData(ByRef iFileNumber As Integer, ByRef iVerNo As Integer)
         '属性データの読込み
         m_udtObjAttribute.ReadObjAttributeData(iFileNumber)
         '寸法線分データの読み込み(必ず存在する)
@@ -20,7 +20,7 @@ Public Structure JwwDimension
         '寸法文字データの読込み(必ず存在)
         m_udtText.ReadTextData(iFileNumber)
         '交線データの読み込み
-        If iVerNosion >= 420 Then
+        If iVerNo >= 420 Then
             FileGet(iFileNumber, m_shtSxfMode)
             m_udtExtensionLine1.ReadLineData(iFileNumber)
             m_udtExtensionLine2.ReadLineData(iFileNumber)

@@ -98,7 +98,7 @@ Public Class JwwGraphicObjList
         FileGet(iFileNumber, strDataType, , False)
         GetDataType = strDataType
     End Function
-    Public Function ReadDataList(ByVal iFileNumber As Integer, ByVal iVerNosion As Integer) As String
+    Public Function ReadDataList(ByVal iFileNumber As Integer, ByVal iVerNo As Integer) As String
         Dim iDataNumber As Integer
         Dim i As Integer
         Dim udtNumber As JwwNumber
@@ -177,7 +177,7 @@ Public Class JwwGraphicObjList
                     m_udtDrawOrder(i).m_lDataTypeOrder = iSolidDataNumber
                 Case DATA_DIMENSION
                     iDimensionDataNumber += 1
-                    m_udtDimensionData(iDimensionDataNumber).ReadMeasureData(iFileNumber, iVerNosion)
+                    m_udtDimensionData(iDimensionDataNumber).ReadMeasureData(iFileNumber, iVerNo)
                     m_udtDrawOrder(i).m_lDataTypeOrder = iDimensionDataNumber
                 Case DATA_BLOCK
                     iBlockDataNumber += 1
