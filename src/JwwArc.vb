@@ -120,7 +120,7 @@ Public Structure JwwArc
         zcEllipse.ColorIndex = m_udtObjAttribute.ColorIndex()
         ' Called before Linetype is assigned, so the named line type can be set on the entity.
         LoadLineType()
-        zcEllipse.Linetype = m_udtObjAttribute.SetLineStyle
+        zcEllipse.Linetype = m_udtObjAttribute.GetLineStyle
         zcEllipse.LineWeight = m_udtObjAttribute.GetLineWeight
 
         idObj = CreateZcadObjectInBlock(strName, zcDoc, zcEllipse)
@@ -156,7 +156,7 @@ Public Structure JwwArc
         zcCircle.Layer = strUnicode
         zcCircle.ColorIndex = m_udtObjAttribute.ColorIndex()
         LoadLineType()
-        zcCircle.Linetype = m_udtObjAttribute.SetLineStyle
+        zcCircle.Linetype = m_udtObjAttribute.GetLineStyle
         zcCircle.LineWeight = m_udtObjAttribute.GetLineWeight
 
     End Sub
@@ -180,7 +180,7 @@ Public Structure JwwArc
         zcArc.Layer = strUnicode
         zcArc.ColorIndex = m_udtObjAttribute.ColorIndex
         LoadLineType()
-        zcArc.Linetype = m_udtObjAttribute.SetLineStyle
+        zcArc.Linetype = m_udtObjAttribute.GetLineStyle
         zcArc.LineWeight = m_udtObjAttribute.GetLineWeight
     End Sub
 
@@ -234,7 +234,7 @@ Public Structure JwwArc
         zcEllipse.Layer = strUnicode
         zcEllipse.ColorIndex = m_udtObjAttribute.ColorIndex()
         LoadLineType()
-        zcEllipse.Linetype = m_udtObjAttribute.SetLineStyle
+        zcEllipse.Linetype = m_udtObjAttribute.GetLineStyle
         zcEllipse.LineWeight = m_udtObjAttribute.GetLineWeight
 
         idObj = CreateZcadObject(zcDoc, zcEllipse)

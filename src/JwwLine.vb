@@ -54,7 +54,7 @@ Public Structure JwwLine
         Utility.LoadLineType()
 
         'DxfGroup(INT) -> PenStyle
-        zcLine.Linetype = m_udtObjAttribute.SetLineStyle()
+        zcLine.Linetype = m_udtObjAttribute.GetLineStyle()
 
         ' A pen colour other than -1 overrides the colour taken from the attribute.
         If iPenColor <> -1 Then

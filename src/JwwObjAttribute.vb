@@ -102,29 +102,29 @@ Public Structure JwwObjAttribute
     ''' Pen styles 1–9 map to named linetypes, and any other value gives "DASHED". These linetypes
     ''' must already be loaded before they are assigned.
     ''' </summary>
-    Function SetLineStyle() As String
+    Function GetLineStyle() As String
 
         Select Case m_bytePenStyle
             Case 1
-                SetLineStyle = "CONTINUOUS"
+                GetLineStyle = "CONTINUOUS"
             Case 2
-                SetLineStyle = "HIDDEN2"
+                GetLineStyle = "HIDDEN2"
             Case 3
-                SetLineStyle = "DASHED"
+                GetLineStyle = "DASHED"
             Case 4
-                SetLineStyle = "DASHED2"
+                GetLineStyle = "DASHED2"
             Case 5
-                SetLineStyle = "CENTER2"
+                GetLineStyle = "CENTER2"
             Case 6
-                SetLineStyle = "CENTER2"
+                GetLineStyle = "CENTER2"
             Case 7
-                SetLineStyle = "PHANTOM2"
+                GetLineStyle = "PHANTOM2"
             Case 8
-                SetLineStyle = "PHANTOM2"
+                GetLineStyle = "PHANTOM2"
             Case 9
-                SetLineStyle = "HIDDEN2"
+                GetLineStyle = "HIDDEN2"
             Case Else
-                SetLineStyle = "DASHED"
+                GetLineStyle = "DASHED"
         End Select
 
     End Function

@@ -48,7 +48,7 @@ Public Structure JwwSolid
     ''' <summary>
     ''' Defaults are applied first, so the layer and colour set after them are kept.
     ''' </summary>
-    Private Sub InsertDot(ByRef zc2DSolidSqr As Solid, ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
+    Private Sub InsertSolid(ByRef zc2DSolidSqr As Solid, ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
         zc2DSolidSqr.SetDatabaseDefaults()
         'レイヤー・色
         Dim strSqrLayer As String
@@ -72,7 +72,7 @@ Public Structure JwwSolid
                 ' Corner 3 goes before corner 2 because a Solid fills its third and fourth
                 ' vertices crosswise. Swapping them changes the filled shape.
                 Dim zcSolid As New Solid(New Point3d(Me.m_dStartX, Me.m_dStartY, 0.0#), New Point3d(Me.m_dEndX, Me.m_dEndY, 0.0#), New Point3d(Me.m_dblPoint3X, Me.m_dblPoint3Y, 0.0#), New Point3d(Me.m_dblPoint2X, Me.m_dblPoint2Y, 0.0#))
-                Call InsertDot(zcSolid, udtHeader)
+                Call InsertSolid(zcSolid, udtHeader)
                 zcArrowId = Utility.CreateZcadObjectInBlock(strName, zcDocument, zcSolid)
         End Select
     End Sub
@@ -88,7 +88,7 @@ Public Structure JwwSolid
                 Return
             Case Else
                 Dim zcSolid As New Solid(New Point3d(Me.m_dStartX, Me.m_dStartY, 0.0#), New Point3d(Me.m_dEndX, Me.m_dEndY, 0.0#), New Point3d(Me.m_dblPoint3X, Me.m_dblPoint3Y, 0.0#), New Point3d(Me.m_dblPoint2X, Me.m_dblPoint2Y, 0.0#))
-                Call InsertDot(zcSolid, udtHeader)
+                Call InsertSolid(zcSolid, udtHeader)
                 zcArrowId = Utility.CreateZcadObject(zcDocument, zcSolid)
         End Select
     End Sub
