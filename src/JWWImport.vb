@@ -262,7 +262,6 @@ Public Class JWWImport
 
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
-        Dim ed As Editor = doc.Editor
 
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Dim dimStyleTbl As DimStyleTable

@@ -33,7 +33,6 @@ Public Structure JwwArc
     End Sub
 
     Public Sub DefineBlockReference(ByVal strName As String, ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
-        Dim idObj As ZcApp.DatabaseServices.ObjectId
         Dim zcDoc As ZcApp.ApplicationServices.Document
         zcDoc = ZcApp.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         ' This is a full circle when the sweep is within 1e-6 of 2π; any other sweep,
@@ -42,11 +41,11 @@ Public Structure JwwArc
             Dim zcCircle As New ZcApp.DatabaseServices.Circle
             zcCircle.Center = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
             InsertCircle(zcCircle, udtHeader)
-            idObj = CreateZcadObjectInBlock(strName, zcDoc, zcCircle)
+            CreateZcadObjectInBlock(strName, zcDoc, zcCircle)
         Else
             Dim zcArc As New ZcApp.DatabaseServices.Arc
             InsertArc(zcArc, udtHeader)
-            idObj = CreateZcadObjectInBlock(strName, zcDoc, zcArc)
+            CreateZcadObjectInBlock(strName, zcDoc, zcArc)
         End If
 
     End Sub
@@ -54,7 +53,6 @@ Public Structure JwwArc
     Public Sub DefineEllipseBlockReference(ByVal strName As String, ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
         Dim ptCenter As ZcApp.Geometry.Point3d
         Dim zcEllipse As ZcApp.DatabaseServices.Ellipse
-        Dim idObj As ZcApp.DatabaseServices.ObjectId
         Dim EndAngle As Double
 
         Dim zcDoc As ZcApp.ApplicationServices.Document = ZcApp.ApplicationServices.Application.DocumentManager.MdiActiveDocument
@@ -123,23 +121,22 @@ Public Structure JwwArc
         zcEllipse.Linetype = m_udtObjAttribute.GetLineStyle
         zcEllipse.LineWeight = m_udtObjAttribute.GetLineWeight
 
-        idObj = CreateZcadObjectInBlock(strName, zcDoc, zcEllipse)
+        CreateZcadObjectInBlock(strName, zcDoc, zcEllipse)
 
     End Sub
 
 
     Public Sub Draw(ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
-        Dim idObj As ZcApp.DatabaseServices.ObjectId
         Dim zcDoc As ZcApp.ApplicationServices.Document = ZcApp.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         If (m_dArcAngle - PAI2 < 0.000001) And (m_dArcAngle - PAI2 > -0.000001) Then
             Dim zcCircle As New ZcApp.DatabaseServices.Circle
             zcCircle.Center = New ZcApp.Geometry.Point3d(m_dStartX, m_dStartY, 0)
             InsertCircle(zcCircle, udtHeader)
-            idObj = CreateZcadObject(zcDoc, zcCircle)
+            CreateZcadObject(zcDoc, zcCircle)
         Else
             Dim zcArc As New ZcApp.DatabaseServices.Arc
             InsertArc(zcArc, udtHeader)
-            idObj = CreateZcadObject(zcDoc, zcArc)
+            CreateZcadObject(zcDoc, zcArc)
         End If
     End Sub
 
@@ -187,7 +184,6 @@ Public Structure JwwArc
     Public Sub DrawEllipse(ByRef udtHeader As JwwFileHeader, Optional ByVal iPenColor As Integer = -1)
         Dim ptCenter As ZcApp.Geometry.Point3d
         Dim zcEllipse As ZcApp.DatabaseServices.Ellipse
-        Dim idObj As ZcApp.DatabaseServices.ObjectId
         Dim EndAngle As Double
 
         Dim zcDoc As ZcApp.ApplicationServices.Document = ZcApp.ApplicationServices.Application.DocumentManager.MdiActiveDocument
@@ -237,7 +233,7 @@ Public Structure JwwArc
         zcEllipse.Linetype = m_udtObjAttribute.GetLineStyle
         zcEllipse.LineWeight = m_udtObjAttribute.GetLineWeight
 
-        idObj = CreateZcadObject(zcDoc, zcEllipse)
+        CreateZcadObject(zcDoc, zcEllipse)
     End Sub
 
     ''' <summary>

@@ -37,7 +37,6 @@ Public Structure JwwBlock
         sName = sName.Replace("*", "_")
 
         ' 単位をチェック
-        Dim zcApp As ZWCAD.ZcadApplication = ZwSoft.ZwCAD.ApplicationServices.Application.ZcadApplication
         Dim dScaleX As Double
         Dim dScaleY As Double
         ' 単位がインチの場合

@@ -54,7 +54,7 @@ Public Structure JwwDot
         Dim zcPoint As New DBPoint()
         InsertDot(zcPoint, udtHeader, -1)
 
-        Dim objid As ObjectId = Utility.CreateZcadObjectInBlock(strName, zcDoc, zcPoint)
+        Utility.CreateZcadObjectInBlock(strName, zcDoc, zcPoint)
         Dim db As Database = zcDoc.Database
         Select Case m_iCode
             Case -3, 0
@@ -78,7 +78,7 @@ Public Structure JwwDot
         Dim zcPoint As New DBPoint()
         InsertDot(zcPoint, udtHeader, -1)
 
-        Dim objid As ObjectId = Utility.CreateZcadObject(zcDoc, zcPoint)
+        Utility.CreateZcadObject(zcDoc, zcPoint)
         Dim db As Database = zcDoc.Database
         Select Case m_iCode
             Case -3, 0

@@ -169,7 +169,6 @@ Public Class JwwFileDrawData
 
         'NOTE: 文字列の頭に付けられた^@BMは画像の指定
         Dim strCode As String = ""
-        Dim strLayer As String = ""
         Dim strName As String
         Dim strText As String = udtText.m_strString
         If Left(strText, 10) = "^@BM%temp%" Then  'テンポラリフォルダー
@@ -195,7 +194,6 @@ Public Class JwwFileDrawData
         If (0 < InStr(strCode, ",")) Then
 
             Dim strLayerList() As String
-            strLayer = Mid(strCode, InStr(strCode, ",") + 1)
             'レイヤ配列に分解してイメージ名を得る
             strLayerList = Split(strCode, ",")
             ReDim Preserve strLayerList(6)

@@ -75,11 +75,10 @@ Public Structure JwwLine
 
         '線を描画
 
-        Dim bID As ObjectId
         Dim zcLine As Line = New Line()
         InsertLine(zcLine, udtHeader, iPenColor)
 
-        bID = Utility.CreateZcadObjectInBlock(strName, doc, zcLine)
+        Utility.CreateZcadObjectInBlock(strName, doc, zcLine)
 
     End Sub
 
@@ -89,11 +88,10 @@ Public Structure JwwLine
 
         '線を描画
 
-        Dim bID As ObjectId
         Dim zcLine As Line = New Line()
         InsertLine(zcLine, udtHeader, iPenColor)
 
-        bID = Utility.CreateZcadObject(doc, zcLine)
+        Utility.CreateZcadObject(doc, zcLine)
 
     End Sub
 

@@ -59,7 +59,6 @@ Public Structure JwwSolid
     End Sub
     Public Sub DefineBlockReference(ByVal strName As String, ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
         Dim zcDocument As Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
-        Dim zcArrowId As ObjectId ' ObjectId
         ' Pen styles 101, 105, 106 and 111 create nothing. Every other style makes one Solid.
         Select Case m_udtObjAttribute.m_bytePenStyle
             Case 101
@@ -73,12 +72,11 @@ Public Structure JwwSolid
                 ' vertices crosswise. Swapping them changes the filled shape.
                 Dim zcSolid As New Solid(New Point3d(Me.m_dStartX, Me.m_dStartY, 0.0#), New Point3d(Me.m_dEndX, Me.m_dEndY, 0.0#), New Point3d(Me.m_dblPoint3X, Me.m_dblPoint3Y, 0.0#), New Point3d(Me.m_dblPoint2X, Me.m_dblPoint2Y, 0.0#))
                 Call InsertSolid(zcSolid, udtHeader)
-                zcArrowId = Utility.CreateZcadObjectInBlock(strName, zcDocument, zcSolid)
+                Utility.CreateZcadObjectInBlock(strName, zcDocument, zcSolid)
         End Select
     End Sub
     Public Sub Draw(ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
         Dim zcDocument As Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
-        Dim zcArrowId As ObjectId ' ObjectId
         Select Case m_udtObjAttribute.m_bytePenStyle
             Case 101
                 Return
@@ -89,7 +87,7 @@ Public Structure JwwSolid
             Case Else
                 Dim zcSolid As New Solid(New Point3d(Me.m_dStartX, Me.m_dStartY, 0.0#), New Point3d(Me.m_dEndX, Me.m_dEndY, 0.0#), New Point3d(Me.m_dblPoint3X, Me.m_dblPoint3Y, 0.0#), New Point3d(Me.m_dblPoint2X, Me.m_dblPoint2Y, 0.0#))
                 Call InsertSolid(zcSolid, udtHeader)
-                zcArrowId = Utility.CreateZcadObject(zcDocument, zcSolid)
+                Utility.CreateZcadObject(zcDocument, zcSolid)
         End Select
     End Sub
 End Structure

@@ -83,17 +83,15 @@ Public Structure JwwText
 
     Public Sub DefineBlockReference(ByVal strName As String, ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
         Dim zcDocument As Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
-        Dim zcArrowId As ObjectId ' ObjectId
         Dim zcText As New DBText
         Call InsertText(zcText, udtHeader)
-        zcArrowId = Utility.CreateZcadObjectInBlock(strName, zcDocument, zcText)
+        Utility.CreateZcadObjectInBlock(strName, zcDocument, zcText)
     End Sub
     Public Sub DrawHText(ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
         Dim zcDocument As Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
-        Dim zcArrowId As ObjectId ' ObjectId
         Dim zcText As New DBText
         Call InsertText(zcText, udtHeader)
-        zcArrowId = Utility.CreateZcadObject(zcDocument, zcText)
+        Utility.CreateZcadObject(zcDocument, zcText)
     End Sub
     Public Sub SetFont(strFontTypeFace As String)
         ' Whatever name is passed, the style is looked up and created for the MS Gothic typeface.
