@@ -20,13 +20,13 @@ Public Class JWWImport
     Public Sub JWWImportCMD()
         Dim udtFileData As JwwFileData
         Dim udtNewDrawingObjList As JwwGraphicObjList
-        Dim strComNum As String, strCom As String
+        Dim strZoom As String, strCom As String
         Dim dScale As Double = 1
         Dim udtNewGraphicObjList As JwwGraphicObjList
-        Dim udtNewGraphicObjListA As List(Of Double)
+        Dim ListScale As List(Of Double)
         Dim ed As ZwSoft.ZwCAD.EditorInput.Editor
         Dim ListLayer As List(Of Short)
-        Dim blockId As ObjectId
+        Dim textStyleId As ObjectId
         Dim iImp As Integer
 
         Err().Clear()
@@ -169,18 +169,17 @@ Public Class JWWImport
                 ListLayer.Sort()
 
                 ed = Application.DocumentManager.MdiActiveDocument.Editor
-                udtNewGraphicObjListA = New List(Of Double)
+                ListScale = New List(Of Double)
 
-                ' Print one line per used group and gather the distinct scales into
-                ' udtNewGraphicObjListA.
+                ' Print one line per used group and gather the distinct scales into ListScale.
                 For iImp = 0 To ListLayer.Count - 1 Step 1
 
                     Dim iGL As Short = ListLayer.Item(iImp)
                     ' The header scale array is indexed directly by the group number, so every
                     ' group number found must lie within that array's bounds.
                     Dim dGLS As Double = udtFileData.m_udtHeader.m_dScale(iGL)
-                    If udtNewGraphicObjListA.IndexOf(dGLS) = -1 Then
-                        udtNewGraphicObjListA.Add(dGLS)
+                    If ListScale.IndexOf(dGLS) = -1 Then
+                        ListScale.Add(dGLS)
                     End If
 
                     Dim strGLName As String = iGL.ToString
@@ -208,8 +207,8 @@ Public Class JWWImport
 
                 ' A new scale is asked for only when all used groups share exactly one scale. With
                 ' mixed scales, or with no objects at all, dScale stays 1 and nothing is rescaled.
-                If udtNewGraphicObjListA.Count = 1 Then
-                    Dim rtn As String = udtNewGraphicObjListA.Item(0).ToString
+                If ListScale.Count = 1 Then
+                    Dim rtn As String = ListScale.Item(0).ToString
                     Dim pStrOpts As PromptStringOptions = New PromptStringOptions(vbLf & "全てのレイヤグループのスケールは、1/" & rtn & "です。スケール値を指定して変更（しない[Enter]）：")
 
 
@@ -224,7 +223,7 @@ Public Class JWWImport
                     ' current scale: input 2 with a current scale of 100 gives dScale 200.
                     Double.TryParse(pStrRes.StringResult, dbl)
                     If dbl <> 0 Then
-                        dScale = dbl * udtNewGraphicObjListA.Item(0)
+                        dScale = dbl * ListScale.Item(0)
                     Else
                         dScale = 1
                     End If
@@ -243,13 +242,13 @@ Public Class JWWImport
 
         ' The text style is set first because the ObjectId it returns becomes the dimension
         ' style's text style.
-        blockId = Me.ChangeFontAndSize(dScale)
-        Me.ChangeDimStyle(dScale, blockId)
+        textStyleId = Me.ChangeFontAndSize(dScale)
+        Me.ChangeDimStyle(dScale, textStyleId)
 
         ' Zooming to extents comes last, so the view covers the drawing after any rescale.
-        strComNum = "zoom" & vbLf & "e" & vbLf
+        strZoom = "zoom" & vbLf & "e" & vbLf
 
-        zcad_App.ActiveDocument.SendCommand(strComNum)
+        zcad_App.ActiveDocument.SendCommand(strZoom)
 
     End Sub
 
@@ -270,18 +269,14 @@ Public Class JWWImport
             If dimStyleTbl IsNot Nothing Then
                 ' Transactionオブジェクトから、テーブルレコードを取得
                 For Each styleid As ObjectId In dimStyleTbl
-                    Dim newobj As DBObject = tr.GetObject(styleid, OpenMode.ForWrite)
-                    Dim dimStyleRec As DimStyleTableRecord = DirectCast(newobj, DimStyleTableRecord)
-                    Dim strDimName As String = dimStyleRec.Name
-                    Dim solid As DBObject
+                    Dim dimStyleRec As DimStyleTableRecord = tr.GetObject(styleid, OpenMode.ForWrite)
 
-                    Select Case strDimName
+                    Select Case dimStyleRec.Name
                         Case "ISO-25"
                             dimStyleRec.Dimtxsty = curTextStyleID
 
-                            solid = newobj
-                            db.Dimstyle = solid.ObjectId()
-                            db.SetDimstyleData(solid)
+                            db.Dimstyle = dimStyleRec.ObjectId
+                            db.SetDimstyleData(dimStyleRec)
                     End Select
 
                 Next
@@ -300,37 +295,33 @@ Public Class JWWImport
     Public Function ChangeFontAndSize(ByVal dScale As Double) As ObjectId
         Dim curTextStyleID As ObjectId = New ObjectId
         Dim ed As Editor = Application.DocumentManager.MdiActiveDocument.Editor
-        Dim mtextFilterList(0) As TypedValue 'Text Filter
+        Dim textFilterList(0) As TypedValue 'Text Filter
         ' DXF group code 0 filters on entity type. "TEXT" matches single-line text only, not
         ' MTEXT.
-        Dim mtextTypeVal As TypedValue = New TypedValue(0, "TEXT")
-        mtextFilterList.SetValue(mtextTypeVal, 0)
-        Dim mtextFilter As SelectionFilter = New SelectionFilter(mtextFilterList)
-        Dim psrTextSelection As PromptSelectionResult = ed.SelectAll(mtextFilter)
+        Dim textTypeVal As TypedValue = New TypedValue(0, "TEXT")
+        textFilterList.SetValue(textTypeVal, 0)
+        Dim textFilter As SelectionFilter = New SelectionFilter(textFilterList)
+        Dim psrTextSelection As PromptSelectionResult = ed.SelectAll(textFilter)
 
         If psrTextSelection.Status = PromptStatus.OK Then
-            Dim mtextSelectionSet As SelectionSet = psrTextSelection.Value
-            Dim aryIds As ObjectId() = mtextSelectionSet.GetObjectIds()
-            Dim tId As ObjectId
+            Dim textSelectionSet As SelectionSet = psrTextSelection.Value
+            Dim aryIds As ObjectId() = textSelectionSet.GetObjectIds()
+            Dim textId As ObjectId
             Dim doc As Document = Application.DocumentManager.MdiActiveDocument
             Dim db As Database = doc.Database
             Using tr As Transaction = db.TransactionManager.StartTransaction()
-                Dim blk As DBObject = tr.GetObject(db.TextStyleTableId, OpenMode.ForWrite)
-                Dim ts As SymbolTable = DirectCast(blk, SymbolTable)
+                Dim ts As SymbolTable = tr.GetObject(db.TextStyleTableId, OpenMode.ForWrite)
                 If ts IsNot Nothing Then
-                    Dim textId As ObjectId
-                    For Each textId In ts
-                        Dim dbObj As DBObject = tr.GetObject(textId, OpenMode.ForWrite)
-                        Dim style As TextStyleTableRecord = DirectCast(dbObj, TextStyleTableRecord)
+                    Dim styleId As ObjectId
+                    For Each styleId In ts
+                        Dim style As TextStyleTableRecord = tr.GetObject(styleId, OpenMode.ForWrite)
                         If style.Font.TypeFace = "MS Gothic" Then
                             style.TextSize = 2.5 * dScale
-                            For Each tId In aryIds
-                                Dim ent As Entity
-                                ent = tr.GetObject(tId, OpenMode.ForWrite)
+                            For Each textId In aryIds
+                                Dim ent As Entity = tr.GetObject(textId, OpenMode.ForWrite)
                                 If TypeOf ent Is DBText Then
-                                    Dim ac As DBText
-                                    ac = ent
-                                    ac.TextStyle = style.ObjectId
+                                    Dim text As DBText = ent
+                                    text.TextStyle = style.ObjectId
                                     curTextStyleID = style.ObjectId
                                 End If
                             Next
