@@ -102,19 +102,19 @@ Public Structure JwwArc
             zcEllipse = New ZcApp.DatabaseServices.Ellipse(ptCenter, normal, New ZcApp.Geometry.Vector3d(m_dRadius, 0, 0), m_dOblateness, m_dStartAngle, EndAngle)
         End If
 
-        Dim wcs As ZcApp.Geometry.Matrix3d = zcDoc.Editor.CurrentUserCoordinateSystem
-        Dim wcs2d As ZcApp.Geometry.CoordinateSystem3d = wcs.CoordinateSystem3d
+        Dim ucs As ZcApp.Geometry.Matrix3d = zcDoc.Editor.CurrentUserCoordinateSystem
+        Dim ucsAxes As ZcApp.Geometry.CoordinateSystem3d = ucs.CoordinateSystem3d
         ' Rotates by the slope about the current UCS Z axis through the ellipse centre.
         ' Rotating after construction keeps the angle conversion relative to the major axis.
-        Dim rotationMatrix3d As ZcApp.Geometry.Matrix3d = ZcApp.Geometry.Matrix3d.Rotation(m_dSlopeAngle, wcs2d.Zaxis, zcEllipse.Center)
+        Dim rotationMatrix3d As ZcApp.Geometry.Matrix3d = ZcApp.Geometry.Matrix3d.Rotation(m_dSlopeAngle, ucsAxes.Zaxis, zcEllipse.Center)
         zcEllipse.TransformBy(rotationMatrix3d)
-        Dim strUnicode As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
+        Dim strLayerName As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
         ' Layer names never contain ASCII spaces; each one becomes U+3000.
-        strUnicode = strUnicode.Replace(" ", ChrW(12288))
+        strLayerName = strLayerName.Replace(" ", ChrW(12288))
         ' Prefixes the group and layer numbers in hex. Group 10 and layer 3 with name "Wall"
         ' give "A-3Wall".
-        strUnicode = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strUnicode
-        zcEllipse.Layer = strUnicode
+        strLayerName = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strLayerName
+        zcEllipse.Layer = strLayerName
         zcEllipse.ColorIndex = m_udtObjAttribute.ColorIndex()
         ' Called before Linetype is assigned, so the named line type can be set on the entity.
         LoadLineType()
@@ -147,10 +147,10 @@ Public Structure JwwArc
         ' Sets database defaults after the geometry but before the layer, colour, line type
         ' and weight. Moving this call later would overwrite those values with defaults.
         zcCircle.SetDatabaseDefaults()
-        Dim strUnicode As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
-        strUnicode = strUnicode.Replace(" ", ChrW(12288))
-        strUnicode = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strUnicode
-        zcCircle.Layer = strUnicode
+        Dim strLayerName As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
+        strLayerName = strLayerName.Replace(" ", ChrW(12288))
+        strLayerName = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strLayerName
+        zcCircle.Layer = strLayerName
         zcCircle.ColorIndex = m_udtObjAttribute.ColorIndex()
         LoadLineType()
         zcCircle.Linetype = m_udtObjAttribute.GetLineStyle
@@ -171,10 +171,10 @@ Public Structure JwwArc
             zcArc.EndAngle = m_dStartAngle + m_dSlopeAngle
         End If
         zcArc.SetDatabaseDefaults()
-        Dim strUnicode As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
-        strUnicode = strUnicode.Replace(" ", ChrW(12288))
-        strUnicode = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strUnicode
-        zcArc.Layer = strUnicode
+        Dim strLayerName As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
+        strLayerName = strLayerName.Replace(" ", ChrW(12288))
+        strLayerName = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strLayerName
+        zcArc.Layer = strLayerName
         zcArc.ColorIndex = m_udtObjAttribute.ColorIndex
         LoadLineType()
         zcArc.Linetype = m_udtObjAttribute.GetLineStyle
@@ -220,14 +220,14 @@ Public Structure JwwArc
             zcEllipse = New ZcApp.DatabaseServices.Ellipse(ptCenter, normal, New ZcApp.Geometry.Vector3d(m_dRadius, 0, 0), m_dOblateness, m_dStartAngle, EndAngle)
         End If
 
-        Dim wcs As ZcApp.Geometry.Matrix3d = zcDoc.Editor.CurrentUserCoordinateSystem
-        Dim wcs2d As ZcApp.Geometry.CoordinateSystem3d = wcs.CoordinateSystem3d
-        Dim rotationMatrix3d As ZcApp.Geometry.Matrix3d = ZcApp.Geometry.Matrix3d.Rotation(m_dSlopeAngle, wcs2d.Zaxis, zcEllipse.Center)
+        Dim ucs As ZcApp.Geometry.Matrix3d = zcDoc.Editor.CurrentUserCoordinateSystem
+        Dim ucsAxes As ZcApp.Geometry.CoordinateSystem3d = ucs.CoordinateSystem3d
+        Dim rotationMatrix3d As ZcApp.Geometry.Matrix3d = ZcApp.Geometry.Matrix3d.Rotation(m_dSlopeAngle, ucsAxes.Zaxis, zcEllipse.Center)
         zcEllipse.TransformBy(rotationMatrix3d)
-        Dim strUnicode As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
-        strUnicode = strUnicode.Replace(" ", ChrW(12288))
-        strUnicode = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strUnicode
-        zcEllipse.Layer = strUnicode
+        Dim strLayerName As String = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer)
+        strLayerName = strLayerName.Replace(" ", ChrW(12288))
+        strLayerName = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strLayerName
+        zcEllipse.Layer = strLayerName
         zcEllipse.ColorIndex = m_udtObjAttribute.ColorIndex()
         LoadLineType()
         zcEllipse.Linetype = m_udtObjAttribute.GetLineStyle

@@ -50,8 +50,8 @@ Public Structure JwwBlock
 
         ' 現在のデータベースを取得する
         Dim db As Database
-        Dim oldDoc As ZwSoft.ZwCAD.ApplicationServices.Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument()
-        db = oldDoc.Database()
+        Dim doc As ZwSoft.ZwCAD.ApplicationServices.Document = ZwSoft.ZwCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument()
+        db = doc.Database()
         Using t As Transaction = db.TransactionManager.StartTransaction()
             ' ブロック テーブルの参照を開く
             Dim bt As BlockTable = t.GetObject(db.BlockTableId, OpenMode.ForWrite)

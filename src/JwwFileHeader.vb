@@ -1003,13 +1003,13 @@ err_:
     ''' Creates one host layer for each group/layer pair, 16 × 16 = 256 calls, from the state codes
     ''' in m_iGroupLay and m_iLay.
     ''' </summary>
-    Public Function SetLayerName()
+    Public Sub SetLayerName()
         Dim i, level, group, check, j As Integer
-        Dim nowlayer As Boolean
-        Dim zlayer As Boolean
-        Dim strlayer As String
-        nowlayer = False
-        zlayer = False
+        Dim bLayerIsOff As Boolean
+        Dim bLayerIsLocked As Boolean
+        Dim strLayerName As String
+        bLayerIsOff = False
+        bLayerIsLocked = False
 
         For i = 0 To 15
             For j = 0 To 15
@@ -1021,38 +1021,38 @@ err_:
                 ' And 2 = 2, so neither flag is set.
                 check = group And level
 
-                ' A result of 1 sets zlayer, and 2 or 3 clears both flags. A result of 0 sets
-                ' nowlayer only when the group or layer state itself is 0: group 0 with layer 3
-                ' gives nowlayer, but group 2 with layer 1 gives neither. A result outside 0 to 3,
-                ' possible only with a state above 3 or below 0, matches no case and keeps the
-                ' flags from the previous pair.
+                ' A result of 1 sets bLayerIsLocked, and 2 or 3 clears both flags. A result of 0
+                ' sets bLayerIsOff only when the group or layer state itself is 0: group 0 with
+                ' layer 3 gives bLayerIsOff, but group 2 with layer 1 gives neither. A result
+                ' outside 0 to 3, possible only with a state above 3 or below 0, matches no case
+                ' and keeps the flags from the previous pair.
                 Select Case check
                     Case 1
-                        nowlayer = False
-                        zlayer = True
+                        bLayerIsOff = False
+                        bLayerIsLocked = True
                     Case 2, 3
-                        nowlayer = False
-                        zlayer = False
+                        bLayerIsOff = False
+                        bLayerIsLocked = False
                     Case 0
                         If group = 0 Or level = 0 Then
-                            nowlayer = True
+                            bLayerIsOff = True
                         Else
-                            nowlayer = False
+                            bLayerIsOff = False
                         End If
-                        zlayer = False
+                        bLayerIsLocked = False
                 End Select
 
-                strlayer = m_strLayName(i, j)
+                strLayerName = m_strLayName(i, j)
                 ' Half-width spaces become the ideographic space U+3000 before the prefix is
                 ' added.
-                strlayer = strlayer.Replace(" ", ChrW(&H3000))
+                strLayerName = strLayerName.Replace(" ", ChrW(&H3000))
                 ' The name is the group and layer index in upper-case hex, a hyphen, then the
                 ' stored name. For example, group 10, layer 15 named "Wall" becomes "A-FWall".
-                strlayer = i.ToString("X") + "-" + j.ToString("X") + strlayer
+                strLayerName = i.ToString("X") + "-" + j.ToString("X") + strLayerName
 
-                Call Utility.CreateZLayer(strlayer, nowlayer, zlayer)
+                Call Utility.CreateZLayer(strLayerName, bLayerIsOff, bLayerIsLocked)
 
             Next
         Next
-    End Function
+    End Sub
 End Class

@@ -40,17 +40,17 @@ Public Structure JwwText
         m_strString = Utility.GetText(iFileNumber, 0)
     End Sub
     Private Sub InsertText(ByRef zcText As DBText, ByRef udtHeader As JwwFileHeader, Optional iPenColor As Integer = -1)
-        Dim SinX As Double
-        Dim SinY As Double
+        Dim dCos As Double
+        Dim dSin As Double
         ' The angle is in degrees: 30 gives a sine of 0.5 and a cosine of about 0.866.
-        SinY = Math.Sin(m_dAngle * 2 * Math.PI / 360)
-        SinX = Math.Cos(m_dAngle * 2 * Math.PI / 360)
+        dSin = Math.Sin(m_dAngle * 2 * Math.PI / 360)
+        dCos = Math.Cos(m_dAngle * 2 * Math.PI / 360)
         Dim insertPointX As Single
         Dim insertPointY As Single
-        Dim strText As String
+        Dim strLayerName As String
         With Me
-            insertPointX = .m_dStartX - .m_dSizeY * SinY
-            insertPointY = .m_dStartY + .m_dSizeY * SinX
+            insertPointX = .m_dStartX - .m_dSizeY * dSin
+            insertPointY = .m_dStartY + .m_dSizeY * dCos
 
             ' SetFont runs before SetDatabaseDefaults so the text takes the style it has just made
             ' current.
@@ -72,11 +72,11 @@ Public Structure JwwText
             zcText.Position = New Point3d(.m_dStartX, .m_dStartY, 0.0#)
             zcText.AlignmentPoint = New Point3d((.m_dStartX + .m_dEndX) / 2, (.m_dStartY + .m_dEndY) / 2, 0.0#)
             'レイヤー・色
-            strText = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer).Replace(" "c, "　"c)
+            strLayerName = udtHeader.m_strLayName(m_udtObjAttribute.m_shtGLayer, m_udtObjAttribute.m_shtLayer).Replace(" "c, "　"c)
             ' Same naming as for solids: hex group, dash, hex layer, then the name with full-width
             ' spaces.
-            strText = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strText
-            zcText.Layer = strText
+            strLayerName = m_udtObjAttribute.m_shtGLayer.ToString("X") & "-" & m_udtObjAttribute.m_shtLayer.ToString("X") & strLayerName
+            zcText.Layer = strLayerName
             zcText.ColorIndex = m_udtObjAttribute.ColorIndex
         End With
     End Sub
@@ -100,13 +100,11 @@ Public Structure JwwText
         Dim db As ZwSoft.ZwCAD.DatabaseServices.Database = doc.Database
 
         Using tr = db.TransactionManager.StartTransaction()
-            Dim tb As DBObject = tr.GetObject(db.TextStyleTableId, OpenMode.ForWrite)
-            Dim symbolTable = DirectCast(tb, ZwSoft.ZwCAD.DatabaseServices.SymbolTable)
+            Dim symbolTable As SymbolTable = tr.GetObject(db.TextStyleTableId, OpenMode.ForWrite)
 
             If (symbolTable IsNot Nothing) Then
-                For Each blkObjId As ObjectId In symbolTable
-                    Dim obj As DBObject = tr.GetObject(blkObjId, OpenMode.ForWrite)
-                    Dim tsTableRecord = DirectCast(obj, ZwSoft.ZwCAD.DatabaseServices.TextStyleTableRecord)
+                For Each styleId As ObjectId In symbolTable
+                    Dim tsTableRecord As TextStyleTableRecord = tr.GetObject(styleId, OpenMode.ForWrite)
                     Dim Font As FontDescriptor = tsTableRecord.Font
                     ' The first style whose typeface matches becomes current and the method
                     ' returns, so only the first call creates a style.
@@ -118,7 +116,7 @@ Public Structure JwwText
                 Next
             End If
 
-            Dim dbObject As ZwSoft.ZwCAD.DatabaseServices.TextStyleTable = tr.GetObject(db.TextStyleTableId, OpenMode.ForWrite, False)
+            Dim styleTable As ZwSoft.ZwCAD.DatabaseServices.TextStyleTable = tr.GetObject(db.TextStyleTableId, OpenMode.ForWrite, False)
 
             Dim tstRecord As TextStyleTableRecord = New ZwSoft.ZwCAD.DatabaseServices.TextStyleTableRecord()
             ' A style already holding this name but another typeface is not matched above, and
@@ -127,7 +125,7 @@ Public Structure JwwText
 
             ' The record joins the table before it is registered with the transaction, so it has
             ' an ObjectId when made current.
-            dbObject.Add(tstRecord)
+            styleTable.Add(tstRecord)
 
             tstRecord.FileName = "MS Gothic"
             tstRecord.Font = New FontDescriptor(strFontTypeFace, False, False, 128, 49)

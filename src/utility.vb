@@ -165,12 +165,9 @@ Module Utility
     '
     '  Arguments    zcDoc           ByRef ?? :
     '-------------------------------------------------------------------------------
-    '  Returns      Out Object:
-    '-------------------------------------------------------------------------------
-    Public Function CreateNullBlockReference( _
+    Public Sub CreateNullBlockReference( _
             ByVal strBlockName As String, _
-            ByRef zcDoc As Document) _
-            As Object
+            ByRef zcDoc As Document)
 
         Dim zcDb As Database = zcDoc.Database
         ' A leading * marks an anonymous block, so every * becomes _, and "*U5" becomes "_U5".
@@ -197,7 +194,7 @@ Module Utility
             End If
             zcTrans.Commit()
         End Using
-    End Function
+    End Sub
 
     '-------------------------------------------------------------------------------
     ' Function Name  CreateZcadObjectInBlock
