@@ -70,14 +70,6 @@ Public Class JwwGraphicObjList
     End Property
     Public Sub New(ByVal iValue As Integer)
         MyBase.New()
-        ReDim m_udtLineData(iValue)
-        ReDim m_udtCircleData(iValue)
-        ReDim m_udtTextData(iValue)
-        ReDim m_udtDotData(iValue)
-        ReDim m_udtSolidData(iValue)
-        ReDim m_udtDimensionData(iValue)
-        ReDim m_udtBlockData(iValue)
-        ReDim m_udtDrawOrder(iValue)
         Initialize(iValue)
     End Sub
     Public Sub Initialize(ByVal iValue As Integer)
@@ -88,7 +80,6 @@ Public Class JwwGraphicObjList
         ReDim m_udtSolidData(iValue)
         ReDim m_udtDimensionData(iValue)
         ReDim m_udtBlockData(iValue)
-        ReDim m_udtDotData(iValue)
         ReDim m_udtDrawOrder(iValue)
     End Sub
     Private Function GetDataType(ByVal iFileNumber As Integer) As String

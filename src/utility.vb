@@ -188,7 +188,7 @@ Module Utility
                     zcBlkTab.UpgradeOpen()
                     zcBlkTab.Add(zcBlkTabRcd)
 
-                    zcTrans.AddNewlyCreatedDBObject(DirectCast(zcBlkTabRcd, DBObject), True)
+                    zcTrans.AddNewlyCreatedDBObject(zcBlkTabRcd, True)
 
                 End Using
             End If
@@ -250,7 +250,7 @@ Module Utility
                     zcBlkTab.UpgradeOpen()
                     zcBlkTab.Add(zcBlkTabRcd)
 
-                    zcTrans.AddNewlyCreatedDBObject(DirectCast(zcBlkTabRcd, DBObject), True)
+                    zcTrans.AddNewlyCreatedDBObject(zcBlkTabRcd, True)
                     CreateZcadObjectInBlock = zcBlkTabRcd.AppendEntity(DirectCast(zcObj, Entity))
                     zcTrans.AddNewlyCreatedDBObject(DirectCast(zcObj, DBObject), True)
 
