@@ -19,10 +19,10 @@ Public Class JWWImport
     <CommandMethod("JWWImport")> _
     Public Sub JWWImportCMD()
         Dim udtFileData As JwwFileData
-        Dim udtNewDrawingObjList As JwwGraphicObjList
+        Dim udtDrawingObjList As JwwGraphicObjList
         Dim strZoom As String, strCom As String
         Dim dScale As Double = 1
-        Dim udtNewGraphicObjList As JwwGraphicObjList
+        Dim udtBlockObjList As JwwGraphicObjList
         Dim ListScale As List(Of Double)
         Dim ed As ZwSoft.ZwCAD.EditorInput.Editor
         Dim ListLayer As List(Of Short)
@@ -52,7 +52,7 @@ Public Class JWWImport
 
                 Utility.PurgeLayers()
 
-                udtNewDrawingObjList = udtFileData.m_udtDrawData.m_udtGraphicObjList
+                udtDrawingObjList = udtFileData.m_udtDrawData.m_udtGraphicObjList
                 ListLayer = New List(Of Short)
 
 
@@ -62,51 +62,51 @@ Public Class JWWImport
                 ' whose UBound is 0 adds nothing.
                 For iBlock As Integer = 1 To UBound(udtFileData.m_udtDrawData.m_udtBlockReference)
 
-                    udtNewGraphicObjList = udtFileData.m_udtDrawData.m_udtBlockReference(iBlock).m_udtGraphicObjList
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtLineData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtLineData(j).m_udtObjAttribute
+                    udtBlockObjList = udtFileData.m_udtDrawData.m_udtBlockReference(iBlock).m_udtGraphicObjList
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtLineData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtLineData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
                         End If
                     Next
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtCircleData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtCircleData(j).m_udtObjAttribute
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtCircleData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtCircleData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
                         End If
                     Next
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtTextData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtTextData(j).m_udtObjAttribute
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtTextData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtTextData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
                         End If
                     Next
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtDotData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtDotData(j).m_udtObjAttribute
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtDotData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtDotData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
                         End If
                     Next
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtSolidData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtSolidData(j).m_udtObjAttribute
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtSolidData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtSolidData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
                         End If
                     Next
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtDimensionData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtDimensionData(j).m_udtObjAttribute
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtDimensionData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtDimensionData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
                         End If
                     Next
-                    For j As Integer = 1 To UBound(udtNewGraphicObjList.m_udtBlockData)
-                        Dim udtAttribute As JwwObjAttribute = udtNewGraphicObjList.m_udtBlockData(j).m_udtObjAttribute
+                    For j As Integer = 1 To UBound(udtBlockObjList.m_udtBlockData)
+                        Dim udtAttribute As JwwObjAttribute = udtBlockObjList.m_udtBlockData(j).m_udtObjAttribute
                         Dim iLayer As Short = udtAttribute.m_shtGLayer
                         If ListLayer.IndexOf(iLayer) = -1 Then
                             ListLayer.Add(iLayer)
@@ -114,50 +114,50 @@ Public Class JWWImport
                     Next
                 Next
 
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtLineData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtLineData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtLineData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtLineData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)
                     End If
                 Next
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtCircleData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtCircleData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtCircleData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtCircleData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)
                     End If
                 Next
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtTextData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtTextData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtTextData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtTextData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)
                     End If
                 Next
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtDotData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtDotData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtDotData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtDotData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)
                     End If
                 Next
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtSolidData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtSolidData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtSolidData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtSolidData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)
                     End If
                 Next
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtDimensionData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtDimensionData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtDimensionData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtDimensionData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)
                     End If
                 Next
-                For j As Integer = 1 To UBound(udtNewDrawingObjList.m_udtBlockData)
-                    Dim udtAttribute As JwwObjAttribute = udtNewDrawingObjList.m_udtBlockData(j).m_udtObjAttribute
+                For j As Integer = 1 To UBound(udtDrawingObjList.m_udtBlockData)
+                    Dim udtAttribute As JwwObjAttribute = udtDrawingObjList.m_udtBlockData(j).m_udtObjAttribute
                     Dim iLayer As Short = udtAttribute.m_shtGLayer
                     If ListLayer.IndexOf(iLayer) = -1 Then
                         ListLayer.Add(iLayer)

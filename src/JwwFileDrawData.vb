@@ -193,26 +193,26 @@ Public Class JwwFileDrawData
 
         If (0 < InStr(strCode, ",")) Then
 
-            Dim strLayerList() As String
-            'レイヤ配列に分解してイメージ名を得る
-            strLayerList = Split(strCode, ",")
-            ReDim Preserve strLayerList(6)
+            Dim strParamList() As String
+            'パラメータ配列に分解してイメージ名を得る
+            strParamList = Split(strCode, ",")
+            ReDim Preserve strParamList(6)
 
             'イメージ名
-            strCode = strLayerList(0)
+            strCode = strParamList(0)
             Dim dScaleX As Single, dScaleY As Single, dScaleZ As Single, dAngle As Single, dOffsetX As Single, dOffsetY As Single
             'X,Y拡大率
-            dScaleX = Val(strLayerList(1))
-            dScaleY = Val(strLayerList(2))
+            dScaleX = Val(strParamList(1))
+            dScaleY = Val(strParamList(2))
             If (0 = dScaleY) Then dScaleY = dScaleX
             'X,Y軸オフセット
-            dOffsetX = Val(strLayerList(3))
-            dOffsetY = Val(strLayerList(4))
+            dOffsetX = Val(strParamList(3))
+            dOffsetY = Val(strParamList(4))
             '縮小率
-            dScaleZ = Val(strLayerList(5))
+            dScaleZ = Val(strParamList(5))
             If (0 = dScaleZ) Then dScaleZ = 1
             '回転角度
-            dAngle = Val(strLayerList(6))
+            dAngle = Val(strParamList(6))
 
             InsertRasterImage(strCode, New Point3d(udtText.m_dStartX, udtText.m_dStartY + dScaleY * (1 - 1 / dScaleZ), 0), New Vector3d(dScaleX, 0, 0) / dScaleZ, New Vector3d(0, dScaleY, 0) / dScaleZ, dAngle)
         End If
