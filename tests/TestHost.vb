@@ -41,7 +41,7 @@ Friend Module TestHost
                 host.StandardInput.Close()
                 Dim dialogDone = Not lines.Contains("JWWImport")
                 Dim limit = DateTime.Now.AddSeconds(90)
-                Do Until host.WaitForExit(300)
+                Do Until output.Wait(300) AndAlso host.WaitForExit(300) ' the output ends only when the host does
                     Assert.True(DateTime.Now < limit, "the host did not end")
                     If Not dialogDone Then
                         Dim dialog = Window("^Open$")
